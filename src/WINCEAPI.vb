@@ -35,7 +35,7 @@ Module WINCEAPI
 	Public Const PBM_GETPOS As Integer = &H408
 	Public Const BM_CLICK As Integer = &HF5
 
-	Public Declare Function CreateFile Lib "Coredll.dll" Alias "CreateFile" (ByVal lpFileName As String, ByVal dwDesiredAccess As UInt32, ByVal dwShareMode As UInt32, ByVal lpSecurityAttributes As Int32, ByVal dwCreationDisposition As UInt32, ByVal dwFlagsAndAttributes As UInt32, ByVal hTemplateFile As Int32) As Int32
+	Public Declare Function CreateFile Lib "Coredll.dll" Alias "CreateFile" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpFileName As String, ByVal dwDesiredAccess As UInt32, ByVal dwShareMode As UInt32, ByVal lpSecurityAttributes As Int32, ByVal dwCreationDisposition As UInt32, ByVal dwFlagsAndAttributes As UInt32, ByVal hTemplateFile As Int32) As Int32
 	''' <summary>
 	''' distance is the high 32 bits of the move. Mode 0 measures from the start of the file.
 	''' </summary>
