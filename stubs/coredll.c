@@ -8,7 +8,7 @@
 #define EEPROM_ADDRESS 0x50
 #define EEPROM_SIZE 256
 
-struct i2c_handle { int slave, subaddress_mode, baud_index; unsigned position; };
+struct i2c_handle { int slave; unsigned position; };
 
 static struct i2c_handle handles[MAX_HANDLES];
 static int handle_count;
@@ -36,8 +36,9 @@ int DeviceIoControl(int h, unsigned code, const unsigned char *in, unsigned in_s
     memcpy(&value, in, 4);
     switch (code) {
     case 0x220000: if (value < 0 || value > 0x7F) return 0; handle->slave = value; return 1;
-    case 0x220004: if (value < 0 || value > 4) return 0; handle->subaddress_mode = value; return 1;
-    case 0x220008: if (value < 0 || value > 4) return 0; handle->baud_index = value; return 1;
+    case 0x220004: /* sub-address mode, I2C_SUBADDRESS_MODE_0 to _32 */
+    case 0x220008: /* baud index, 0 to MAX_SCALE_ENTRY - 1 */
+        return value >= 0 && value <= 4;
     default: return 0;
     }
 }
