@@ -63,8 +63,8 @@ Module WINCEAPI
 	Public Declare Function SendMessageA Lib "coredll.dll" Alias "SendMessage" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As PBRANGE) As Integer
 
 	Public Structure PBRANGE
-		Public iLow As Long
-		Public iHigh As Long
+		Public iLow As Integer
+		Public iHigh As Integer
 	End Structure
 
 	Public Declare Function InternetGetConnectedState Lib "Wininet.dll" Alias "InternetGetConnectedState" (ByRef flag As Integer, ByVal mode As Integer) As Integer
@@ -105,7 +105,7 @@ Module WINCEAPI
 
 	' return true if buffer compare equal
 	Public Function ByteCompare(ByRef a() As Byte, ByVal index_a As UInt32, ByRef b() As Byte, ByVal index_b As UInt32, ByVal size As Integer) As Boolean
-		Dim i As UInt32
+		Dim i As Integer
 		For i = 0 To size - 1
 			If (a(index_a + i) <> b(index_b + i)) Then Return False
 		Next

@@ -46,6 +46,11 @@ Public Class I2CDriverTests
 		Assert.Equal(4, bytes.Length)
 		Assert.Equal(address, WINCEAPI.BytesToStruct(bytes, GetType(I2CDriver.ADDR)))
 		Assert.Null(WINCEAPI.BytesToStruct(New Byte(2) {}, GetType(I2CDriver.ADDR)))
+		' PBRANGE has the native layout that PBM_GETRANGE fills: two 32-bit values.
+		Dim range As WINCEAPI.PBRANGE
+		range.iLow = 1 : range.iHigh = 2
+		WINCEAPI.StructToBytes(range, bytes)
+		Assert.Equal(New Byte() {1, 0, 0, 0, 2, 0, 0, 0}, bytes)
 	End Sub
 
 	<Fact>
