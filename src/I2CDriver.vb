@@ -28,8 +28,7 @@ Public Class I2CDriver
 		tmp_null(0) = 0 : tmp_null(1) = 0 : tmp_null(2) = 0 : tmp_null(3) = 0
 
 		Handle = WINCEAPI.CreateFile("I2C1:", WINCEAPI.GENERIC_READ Or WINCEAPI.GENERIC_WRITE, 0, 0, WINCEAPI.OPEN_EXISTING, 0, 0)
-		' &HFFFFFFFF is the Integer -1, the same value as INVALID_HANDLE_VALUE.
-		If Handle = 0 Or Handle = &HFFFFFFFF Then Return False
+		If Handle = 0 Or Handle = WINCEAPI.INVALID_HANDLE_VALUE Then Return False
 
 		' Set I2C sub address mode
 		WINCEAPI.StructToBytes(_MODE, tmp)
