@@ -23,7 +23,7 @@ Public Class I2CDriver
 	Public Function Initialize() As Boolean
 		Dim r As Boolean
 
-		_MODE.mode = I2C.FULLSPEED_MODE
+		_MODE.mode = I2C.I2C_SUBADDRESS_MODE_8
 		_ADDR.address = 0
 		tmp_null(0) = 0 : tmp_null(1) = 0 : tmp_null(2) = 0 : tmp_null(3) = 0
 
@@ -33,8 +33,7 @@ Public Class I2CDriver
 		' Set I2C sub address mode
 		WINCEAPI.StructToBytes(_MODE, tmp)
 
-		' Sends mode value 1 (FULLSPEED_MODE, equal to I2C_SUBADDRESS_MODE_8) as 4 bytes. Only the
-		' baud-index result below is returned.
+		' Only the baud-index result below is returned.
 		r = WINCEAPI.DeviceIoControl(Handle, IOCTL_I2C_SET_SUBADDRESS_MODE, tmp, 4, tmp_null, 0, 0, 0)
 
 		'Set I2C baud index
